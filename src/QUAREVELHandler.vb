@@ -270,6 +270,7 @@ Partial Public Class QUAREVELHandler : Inherits EddCustomHandler
             Case "Elevation", "Elevation_Unit", "Elevation_Method"
                 ERR09(e)
             Case "State", "County"
+                ERR04(e)
                 ERR53(e)
             Case "Well_Type", "Well_Aquifer_Name", "Well_Formation_Type"
                 ERR10(e)
