@@ -21,9 +21,9 @@ Namespace EarthSoft.Common
                 owner.Invoke(New Action(Of String)(AddressOf Show), text)
                 Return
             End If
-            Using box As New Form With {.Name = "Message", .Text = "Message", .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterScreen, .AutoSize = True}
+            Using box As New Form With {.Name = "Message", .Text = "Message", .FormBorderStyle = FormBorderStyle.FixedDialog, .StartPosition = FormStartPosition.CenterScreen, .ClientSize = New Drawing.Size(400, 130)}
                 Dim ok As New Button With {.Text = "OK", .DialogResult = DialogResult.OK, .Dock = DockStyle.Bottom}
-                box.Controls.Add(New Label With {.Name = "text", .Text = text, .AutoSize = True, .MaximumSize = New Drawing.Size(400, 0), .Padding = New Padding(12)})
+                box.Controls.Add(New Label With {.Name = "text", .Text = text, .Dock = DockStyle.Fill, .Padding = New Padding(12)})
                 box.Controls.Add(ok)
                 box.AcceptButton = ok
                 box.ShowDialog(owner)
