@@ -267,7 +267,7 @@ Partial Public Class QUAREVELHandler : Inherits EddCustomHandler
                 ERR07(e)
             Case "Map_Scale", "Geopositioning_Method"
                 ERR08(e)
-            Case "Elevation", "Elevation_Unit", "Elevation_Method"
+            Case "Elevation", "Elevation_Unit", "Elevation_Method", "Elevation_Datum"
                 ERR09(e)
             Case "State", "County"
                 ERR04(e)
