@@ -16,7 +16,7 @@ Namespace EarthSoft.Common
     ''' <summary>The host's message box: a small dialog with the text and an OK button.</summary>
     Public NotInheritable Class Message
         Public Shared Sub Show(ByVal text As String)
-            Dim owner As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault()
+            Dim owner As Form = Application.OpenForms.Cast(Of Form).LastOrDefault()
             If owner IsNot Nothing AndAlso owner.InvokeRequired Then
                 owner.Invoke(New Action(Of String)(AddressOf Show), text)
                 Return

@@ -1,6 +1,6 @@
 ' Stand-in for the host's submission service and its proxy EarthSoft.enterprise.earthsoft.com.edpSubmit
 ' (not to be had). The service runs in this process: users and passwords come from the settings
-' file edpSubmit.users beside this assembly (a user and password a line, tab-separated), and
+' file edpSubmit.users in the program's folder (a user and password a line, tab-separated), and
 ' received EDDs are stored in the folder "edpSubmit" of the user's working folder.
 Imports System.Collections.Concurrent
 
@@ -13,7 +13,7 @@ Namespace EarthSoft.enterprise.earthsoft.com
 
         ''' <summary>A token for a listed user and password; an empty string otherwise.</summary>
         Public Function authenticateUser(ByVal user As String, ByVal password As String) As String
-            Dim users As String = Path.Combine(Path.GetDirectoryName(GetType(edpSubmit).Assembly.Location), "edpSubmit.users")
+            Dim users As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "edpSubmit.users")
             If Not File.ReadAllLines(users).Contains(user & ControlChars.Tab & password) Then Return String.Empty
             Dim token As String = Guid.NewGuid().ToString()
             Received(token) = New MemoryStream()
