@@ -116,7 +116,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub SignAndSubmitTheEdd()
-        Dim efd As EddFormatDefinition = Edd.Load("Project: Project_ID; P1")
+        Dim efd As EddFormatDefinition = Edd.Load("Project: Project_ID|Project_Plan_Approved_Indicator; P1|Y")
         Dim submit As Func(Of String, Action(Of Form)) = Function(password) Sub(sign)
                                                                                 Dialogs.SignAs(sign, "submitter", password)
                                                                                 sign.Controls("btnSubmit").Visible = True
@@ -124,23 +124,25 @@ Public Class JobTests
                                                                             End Sub
         Dim started As DateTime = DateTime.Now
         Dim messages As List(Of String)
-        Using dialogs As New Dialogs(submit("wrong"), submit("secret"))
-            For attempt As Integer = 1 To 2
+        Using dialogs As New Dialogs(submit("wrong"), submit("secret"), submit("secret"))
+            For attempt As Integer = 1 To 3
+                If attempt = 3 Then efd.Tables("Project").Rows(0)("Project_Plan_Approval_Agency") = "DEQ"
                 Using sign As New SignSubmit(efd)
                     sign.ShowDialog()
                 End Using
             Next
             messages = dialogs.Messages
         End Using
-        Assert.Equal(2, messages.Count)
+        Assert.Equal(3, messages.Count)
         Assert.StartsWith("Your Username and Password were not accepted", messages(0))
-        Assert.StartsWith("Your EDD (", messages(1))
+        Assert.StartsWith("Unable to zip EDD.", messages(1))
+        Assert.StartsWith("Your EDD (", messages(2))
 
-        Dim eddName As String = messages(1).Split("("c, ")"c)(1)
+        Dim eddName As String = messages(2).Split("("c, ")"c)(1)
         Dim stored As String = Path.Combine(EarthSoft.Common.Settings.GetLocalWorkingFolder(), "edpSubmit", eddName)
         Assert.True(File.GetLastWriteTime(stored) >= started.AddSeconds(-1))
         Using zip As ZipArchive = ZipFile.OpenRead(stored)
-            Assert.NotNull(zip.GetEntry("signature.txt"))
+            Assert.Contains("DEQ", New StreamReader(zip.GetEntry("Project.txt").Open()).ReadToEnd())
         End Using
     End Sub
 
