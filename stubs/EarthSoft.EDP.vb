@@ -90,7 +90,7 @@ Namespace EarthSoft.EDP
 
         Public Sub Parse(ByVal text As String)
             parsed.Clear()
-            For Each m As Match In Regex.Matches(If(text, String.Empty), "^\[(\w+)\]", RegexOptions.Multiline)
+            For Each m As Match In Regex.Matches(text, "^\[(\w+)\]", RegexOptions.Multiline)
                 parsed.Add(CodeOf(m.Groups(1).Value))
             Next
         End Sub
