@@ -80,8 +80,8 @@ Public Class HostWindow
 
     Private Shared Function CellErrors(ByVal grid As DataGridView, ByVal cell As DataGridViewCell) As String
         If cell Is Nothing Then Return String.Empty
-        Dim row As DataRowView = TryCast(grid.Rows(cell.RowIndex).DataBoundItem, DataRowView)
-        If row Is Nothing Then Return String.Empty
-        Return row.Row.GetColumnError(grid.Columns(cell.ColumnIndex).DataPropertyName)
+        Dim args As GridCellEventArgs = CellEvent(grid, cell.ColumnIndex, cell.RowIndex)
+        If args Is Nothing Then Return String.Empty
+        Return args.Cell.Row.ListObject.Row.GetColumnError(args.Cell.Column.Key)
     End Function
 End Class
