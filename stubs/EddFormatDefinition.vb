@@ -82,8 +82,9 @@ Namespace EarthSoft.EDP
         Public Function SignAndSave(ByVal fileName As String, ByVal user As String, ByVal hashedPassword As String) As Boolean
             If HoldsErrors() Then Return False
             Using stream As FileStream = File.Create(fileName)
-                Return SignAndSave(stream, user, hashedPassword)
+                WriteSigned(stream, user, hashedPassword)
             End Using
+            Return True
         End Function
 
         ''' <summary>
@@ -93,6 +94,11 @@ Namespace EarthSoft.EDP
         ''' </summary>
         Public Function SignAndSave(ByVal stream As Stream, ByVal user As String, ByVal hashedPassword As String) As Boolean
             If HoldsErrors() Then Return False
+            WriteSigned(stream, user, hashedPassword)
+            Return True
+        End Function
+
+        Private Sub WriteSigned(ByVal stream As Stream, ByVal user As String, ByVal hashedPassword As String)
             Dim data As New MemoryStream()
             Using zip As New ZipArchive(stream, ZipArchiveMode.Create, True)
                 For Each table As DataTable In Tables
@@ -108,8 +114,7 @@ Namespace EarthSoft.EDP
                 Dim signature As String = String.Format("user{0}{1}{2}password{0}{3}{2}checksum{0}{4}{2}", ControlChars.Tab, user, vbCrLf, hashedPassword, New EarthSoft.Common.Utilities.Checksum(data).ToString())
                 WriteEntry(zip, "signature.txt", Encoding.UTF8.GetBytes(signature))
             End Using
-            Return True
-        End Function
+        End Sub
 
         Private Shared Sub WriteEntry(ByVal zip As ZipArchive, ByVal name As String, ByVal bytes As Byte())
             Using entry As Stream = zip.CreateEntry(name).Open()
