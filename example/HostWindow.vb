@@ -14,7 +14,7 @@ Public Class HostWindow
         Size = New Drawing.Size(1000, 600)
         Dim tabs As New TabControl With {.Dock = DockStyle.Fill}
         For Each table As DataTable In efd.Tables
-            Dim grid As New DataGridView With {.Dock = DockStyle.Fill, .AutoGenerateColumns = False}
+            Dim grid As New DataGridView With {.Dock = DockStyle.Fill, .AutoGenerateColumns = False, .AllowUserToAddRows = False}
             For Each column As DataColumn In table.Columns
                 Dim gridColumn As DataGridViewColumn = New DataGridViewTextBoxColumn()
                 If column.ColumnName = "File_Name" OrElse column.ColumnName = "Result_File_Name" Then gridColumn = New DataGridViewButtonColumn()
