@@ -118,8 +118,9 @@ Public Class SignSubmit
                 Case SignSubmitType.Submit
                     statusStrip.Panels.Item("progressBar").Visible = True
                     ' Submit returns right away. The Finally block below runs before the worker's
-                    ' first report, so the worker sets its own status text.
-                    BackgroundWorker1.RunWorkerAsync()
+                    ' first report, so the worker sets its own status text. The EDD's name is made
+                    ' here, on the form's thread, and handed to the worker.
+                    BackgroundWorker1.RunWorkerAsync(String.Format("{0:yyyyMMdd HHmm}.{1}.{2}.zip", DateTime.Now, cmbFacility.Text, m_EFD.Schema.Id))
             End Select
         Catch ex As Exception
             Message.Show(ex)
@@ -136,7 +137,7 @@ Public Class SignSubmit
     ''' </summary>
     Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
         Dim bSuccess As Boolean
-        Dim eddName As String = String.Format("{0:yyyyMMdd HHmm}.{1}.{2}.zip", DateTime.Now, cmbFacility.Text, m_EFD.Schema.Id)
+        Dim eddName As String = CStr(e.Argument)
         Dim edpSubmit As EarthSoft.enterprise.earthsoft.com.edpSubmit = m_EFD.CustomHandler.edpSubmit
         If Not BackgroundWorker1.CancellationPending Then
             BackgroundWorker1.ReportProgress(0, "Authentication ...")
@@ -209,6 +210,7 @@ Public Class SignSubmit
                             edpSubmit = Nothing
                             BackgroundWorker1.ReportProgress(0, "Complete.")
                             Message.Show(String.Format("Your EDD ({0}) has been successfully submitted.  Please check your email for further information.", eddName))
+                            e.Result = True
                         End If
                     End If
                 End If
@@ -230,10 +232,16 @@ dontSend:
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         statusStrip.Panels.Item("progressBar").Visible = False
-        ' If closing started the cancel, the form is already closing, so it is not closed again.
+        If e.Error IsNot Nothing Then
+            log.Error(e.Error.Message, e.Error)
+            Message.Show(e.Error)
+            statusStrip.Panels.Item("statusText").Text = String.Empty
+        End If
+        ' Only a submitted EDD closes the form, so after a failure the user can try again. If
+        ' closing started the cancel, the form is already closing, so it is not closed again.
         ' The flag is reset for any later run.
         If Not Me.IsCancelled Then
-            Me.Close()
+            If e.Error Is Nothing AndAlso CBool(e.Result) Then Me.Close()
         Else
             Me.IsCancelled = False
         End If

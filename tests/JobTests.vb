@@ -117,28 +117,39 @@ Public Class JobTests
     <Fact>
     Public Sub SignAndSubmitTheEdd()
         Dim efd As EddFormatDefinition = Edd.Load("Project: Project_ID|Project_Plan_Approved_Indicator; P1|Y")
-        Dim submit As Func(Of String, Action(Of Form)) = Function(password) Sub(sign)
-                                                                                Dialogs.SignAs(sign, "submitter", password)
-                                                                                sign.Controls("btnSubmit").Visible = True
-                                                                                Dialogs.Click(sign, "btnSubmit")
-                                                                            End Sub
+        Dim users As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "edpSubmit.users")
         Dim started As DateTime = DateTime.Now
         Dim messages As List(Of String)
-        Using dialogs As New Dialogs(submit("wrong"), submit("secret"), submit("secret"))
-            For attempt As Integer = 1 To 3
-                If attempt = 3 Then efd.Tables("Project").Rows(0)("Project_Plan_Approval_Agency") = "DEQ"
-                Using sign As New SignSubmit(efd)
-                    sign.ShowDialog()
-                End Using
-            Next
+        Dim openAfter As New List(Of Boolean)
+        Using dialogs As New Dialogs(
+            Sub(sign)
+                Dim progress As Infragistics.Win.UltraWinStatusBar.UltraStatusPanel = DirectCast(sign.Controls("statusStrip"), Infragistics.Win.UltraWinStatusBar.UltraStatusBar).Panels.Item("progressBar")
+                For Each password As String In {"secret", "wrong", "secret", "secret"}
+                    If openAfter.Count = 0 Then File.Move(users, users & ".away")
+                    If openAfter.Count = 1 Then File.Move(users & ".away", users)
+                    If openAfter.Count = 3 Then efd.Tables("Project").Rows(0)("Project_Plan_Approval_Agency") = "DEQ"
+                    Dialogs.SignAs(sign, "submitter", password)
+                    sign.Controls("btnSubmit").Visible = True
+                    Dialogs.Click(sign, "btnSubmit")
+                    Do While progress.Visible
+                        Application.DoEvents()
+                    Loop
+                    openAfter.Add(sign.Visible)
+                Next
+            End Sub)
+            Using sign As New SignSubmit(efd)
+                sign.ShowDialog()
+            End Using
             messages = dialogs.Messages
         End Using
-        Assert.Equal(3, messages.Count)
-        Assert.StartsWith("Your Username and Password were not accepted", messages(0))
-        Assert.StartsWith("Unable to zip EDD.", messages(1))
-        Assert.StartsWith("Your EDD (", messages(2))
+        Assert.Equal({True, True, True, False}, openAfter)
+        Assert.Equal(4, messages.Count)
+        Assert.Contains("edpSubmit.users", messages(0))
+        Assert.StartsWith("Your Username and Password were not accepted", messages(1))
+        Assert.StartsWith("Unable to zip EDD.", messages(2))
+        Assert.StartsWith("Your EDD (", messages(3))
 
-        Dim eddName As String = messages(2).Split("("c, ")"c)(1)
+        Dim eddName As String = messages(3).Split("("c, ")"c)(1)
         Dim stored As String = Path.Combine(EarthSoft.Common.Settings.GetLocalWorkingFolder(), "edpSubmit", eddName)
         Assert.True(File.GetLastWriteTime(stored) >= started.AddSeconds(-1))
         Using zip As ZipArchive = ZipFile.OpenRead(stored)
