@@ -514,7 +514,7 @@ Partial Public Class QUAREVELHandler
             Dim rows() As DataRow = dtActivityType.Select(String.Format("activity_code='{0}'", r("Activity_Type").ToString.Replace("'", "''")))
             ' AndAlso keeps rows(0) from being read when the Activity_Type is not in the lookup.
             ' An unknown type clears the error.
-            If rows.Length > 0 AndAlso rows(0)("sample_meth_required") = "Y" Then
+            If rows.Length > 0 AndAlso rows(0)("sample_meth_required").ToString = "Y" Then
                 Me.AddError(e.Row, e.Row.Table.Columns("Sample_Collection_Method_ID"), EddErrors.RuleSampleMethodRequired)
             Else
                 Me.RemoveError(e.Row, e.Row.Table.Columns("Sample_Collection_Method_ID"), EddErrors.RuleSampleMethodRequired)

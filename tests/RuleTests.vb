@@ -33,6 +33,19 @@ Public Class RuleTests
         Edd.AssertRule(flagged, code, fix, tables)
     End Sub
 
+    <Fact>
+    Public Sub ActivityTypeWithoutSampleMethodFlagRequiresNoMethod()
+        Dim folder As String = Edd.NewFolder()
+        Dim schema As String = Path.Combine(folder, "QUAREVEL.xsd")
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QUAREVEL.xsd"), schema)
+        File.WriteAllText(Path.Combine(folder, "QUAREVEL-enum.xsd"), File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QUAREVEL-enum.xsd")).Replace("""S-R"" edd:sample_meth_required_yn=""Y""", """S-R"""))
+        Dim efd As New EddFormatDefinition(schema)
+        efd.CustomHandler = New QUAREVELHandler()
+        Dim row As DataRow = efd.Tables("Activity").Rows.Add("A1")
+        row("Activity_Type") = "S-R"
+        Assert.Equal(String.Empty, row.GetColumnError("Sample_Collection_Method_ID"))
+    End Sub
+
     <Theory>
     <InlineData("Sample_Fraction", EddErrors.RuleConditionalInvalid, "Sample_Fraction=Dissolved", "Result: Activity_ID|Characteristic_ID|Sample_Fraction; A1|7440-38-2|na")>
     <InlineData("Laboratory_Name", EddErrors.RuleRequired, "Laboratory_Name=Lab A", "Result: Activity_ID|Analytical_Method_ID; A1|EPA 200.8", "Activity: Activity_ID|Activity_Type; A1|S-R")>
