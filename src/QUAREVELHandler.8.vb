@@ -57,6 +57,7 @@ Partial Public Class QUAREVELHandler
                     fs.Read(b, 0, CInt(fs.Length))
                     EDPCells.Item("File_Content").value = Convert.ToBase64String(b)
                 Catch ex As Exception
+                    EarthSoft.Common.Message.Show(ex)
                 Finally
                     fs.Close()
                 End Try
@@ -78,6 +79,7 @@ Partial Public Class QUAREVELHandler
                     fs.Read(b, 0, CInt(fs.Length))
                     EDPCells.Item("Result_File_Content").value = Convert.ToBase64String(b)
                 Catch ex As Exception
+                    EarthSoft.Common.Message.Show(ex)
 
                 Finally
                     fs.Close()
