@@ -25,10 +25,10 @@ Partial Public Class QUAREVELHandler
         ' Any dialog result except Cancel is treated as a file choice.
         If Not fileDialog.ShowDialog() = DialogResult.Cancel Then
             e.Cell.Value = (Path.GetFileName(fileDialog.FileName))
-            PopulatedFileFields(e, fileDialog.FileName)
+            PopulateFileFields(e, fileDialog.FileName)
         End If
     End Sub
-    Private Sub PopulatedFileFields(ByVal e As Object, ByVal filename As String)
+    Private Sub PopulateFileFields(ByVal e As Object, ByVal filename As String)
         Dim EDPCells As Object
         EDPCells = e.cell.row.cells
         If e.cell.band.key = "AttachedDocuments" Then
@@ -120,13 +120,13 @@ Partial Public Class QUAREVELHandler
     Public Function GetSampleID(ByVal eddRow As DataRow, ByVal targetRow As DataRow) As Integer
         Static _lastActivityId As String = String.Empty
         Static _cachedSampleId As Integer
-        Dim BottleID As String
+        Dim activityId As String
 
-        BottleID = eddRow("Activity_ID").ToString()
+        activityId = eddRow("Activity_ID").ToString()
         ' The lookup runs only when Activity_ID differs from the previous call, so rows sorted by
         ' activity reuse the key. A result of -1 is also kept until the Activity_ID changes.
-        If Not _lastActivityId.Equals(BottleID) Then
-            _lastActivityId = BottleID
+        If Not _lastActivityId.Equals(activityId) Then
+            _lastActivityId = activityId
             Dim dv As DataView = targetRow.Table.DataSet.Tables("dt_sample").DefaultView
             ' Doubling single quotes stops a quote in the ID from ending the filter literal.
             dv.RowFilter = "sys_sample_code = '" & _lastActivityId.Replace("'", "''") & "'"

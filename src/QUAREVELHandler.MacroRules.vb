@@ -427,7 +427,7 @@ Partial Public Class QUAREVELHandler
     ''' <summary>
     ''' Late-bound overload for grid cell events. Cell.Column.Key on e is resolved only at run time.
     ''' </summary>
-    Private Function IsBiologiacalResult(ByVal e As Object) As Boolean
+    Private Function IsBiologicalResult(ByVal e As Object) As Boolean
         Select Case e.Cell.Column.Key
             Case "Biological_Taxonomic_Name", "Biological_Unidentified_Species_Name", "Biological_Tissue_Anatomy_Name"
                 Return True
@@ -439,7 +439,7 @@ Partial Public Class QUAREVELHandler
     ''' <summary>
     ''' Checks the same three columns as the grid overload, for DataTable column-change events.
     ''' </summary>
-    Private Function IsBiologiacalResult(ByVal e As System.Data.DataColumnChangeEventArgs) As Boolean
+    Private Function IsBiologicalResult(ByVal e As System.Data.DataColumnChangeEventArgs) As Boolean
         Select Case e.Column.ColumnName
             Case "Biological_Taxonomic_Name"
                 Return True

@@ -16,7 +16,7 @@ Partial Public Class QUAREVELHandler
     Private Sub Result_Refresh(sender As Object, e As Object, edp As Object)
         ' Biological rows recheck Biological_Intent on every edit, whatever the column. An
         ' Activity_ID edit on such a row therefore rechecks it twice.
-        If IsBiologiacalResult(e) Then
+        If IsBiologicalResult(e) Then
             edp.AfterCellUpdate(sender, e.Cell.Row.Cells("Biological_Intent"))
         End If
 

@@ -368,8 +368,8 @@ Partial Public Class QUAREVELHandler : Inherits EddCustomHandler
 
     Private Sub CheckResult(ByVal sender As Object, ByVal e As System.Data.DataColumnChangeEventArgs)
         ' This runs before the column dispatch for any column change on a row where
-        ' IsBiologiacalResult is true. A Biological_Intent change can therefore reach ERR45 twice.
-        If IsBiologiacalResult(e) Then ERR45(e)
+        ' IsBiologicalResult is true. A Biological_Intent change can therefore reach ERR45 twice.
+        If IsBiologicalResult(e) Then ERR45(e)
 
 
         Select Case e.Column.ColumnName
