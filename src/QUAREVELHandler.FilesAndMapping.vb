@@ -7,9 +7,6 @@ Imports System.Windows.Forms
 Partial Public Class QUAREVELHandler
     Inherits EddCustomHandler
 
-#Region "Global variables"
-#End Region
-
     Private Sub AttachedDocuments_Refresh(ByVal sender As System.Object, ByVal e As System.Object, ByVal edp As System.Object)
         ' Only edits to File_Type pass on the File_Type_ID cell for refresh.
         If e.Cell.Column.Key = "File_Type" Then

@@ -4,11 +4,7 @@ Imports System.Text.RegularExpressions
 Partial Public Class QUAREVELHandler
     Inherits EddCustomHandler
 
-#Region "Member Variables"
-
-#End Region
-
-#Region " Macro rules -- ERR37 thru ERR48 "
+#Region " Macro rules -- ERR37 thru ERR56 "
 
     ''' <summary>
     ''' Each of the paired fields is flagged only when the other is filled. When both are empty or

@@ -4,8 +4,6 @@ Imports log4net
 Partial Public Class QUAREVELHandler
     Inherits EddCustomHandler
 
-#Region "Activity"
-
 #Region "Result"
 
     ''' <summary>
@@ -70,8 +68,6 @@ Partial Public Class QUAREVELHandler
                 edp.AfterCellUpdate(sender, e.Cell.Row.Cells("Lower_Reporting_Limit_Value"))
         End Select
     End Sub
-
-#End Region
 
 #End Region
 

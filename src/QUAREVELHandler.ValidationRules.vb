@@ -4,12 +4,6 @@ Imports EarthSoft.Common
 Partial Public Class QUAREVELHandler
     Inherits EarthSoft.EDP.EddCustomHandler
 
-#Region "Internal Variables"
-
-
-    Private _cachedSampleId As Integer
-#End Region
-
 #Region "Validation Rules"
 
     ''' <summary>

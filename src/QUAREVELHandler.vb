@@ -459,7 +459,4 @@ Partial Public Class QUAREVELHandler : Inherits EddCustomHandler
 
 #End Region
 
-#Region "Declare Errors"
-
-#End Region
 End Class
